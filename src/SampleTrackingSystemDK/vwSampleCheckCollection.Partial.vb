@@ -1,0 +1,282 @@
+Option Strict On
+Option Explicit On 
+
+Imports System
+Imports System.Data
+Imports System.Collections
+Imports System.ComponentModel
+Imports SampleTrackingSystemDK.SampleTrackingSystemDKBusinessFramework
+Imports SampleTrackingSystemDK
+
+Namespace SampleTrackingSystemDK
+
+
+	''' <summary>
+	''' List view over one typed Sample table. Items are wrappers built on demand around its rows,
+	''' so the table holds all data and this object holds only the filter.
+	''' </summary>
+	Public Class vwSampleCheckCollection
+		Implements IList,ICollection,IEnumerable
+
+        Private m_Filter As String
+
+        Private m_DataTable As vwSampleCheckDataSet.SampleDataTable
+        Private m_DataSet As vwSampleCheckDataSet
+
+
+        ''' <summary>
+        ''' The table must belong to a vwSampleCheckDataSet, because Fill and FillPage load into
+        ''' that owning dataset. A table owned by another dataset type fails the cast.
+        ''' </summary>
+        Public Sub New(ByVal dataTable As vwSampleCheckDataSet.SampleDataTable)
+            MyBase.New()
+            Me.m_DataTable = dataTable
+            Me.m_DataSet = CType(Me.m_DataTable.DataSet, vwSampleCheckDataSet)
+        End Sub
+
+        Public Sub New()
+            MyBase.New()
+            Me.m_DataSet = New vwSampleCheckDataSet()
+            Me.m_DataTable = Me.m_DataSet.Sample
+        End Sub
+
+        Public Property Filter() As String
+            Get
+                Return Me.m_Filter
+            End Get
+            Set(ByVal Value As String)
+                Me.m_Filter = Value
+            End Set
+        End Property
+
+
+        Public ReadOnly Property vwSampleCheckDataSet() As vwSampleCheckDataSet
+            Get
+                Return Me.m_DataSet
+            End Get
+        End Property
+
+        Public ReadOnly Property SampleDataTable() As vwSampleCheckDataSet.SampleDataTable
+            Get
+                Return Me.m_DataTable
+            End Get
+        End Property
+
+
+        ''' <summary>
+        ''' Unlike Fill and FillPage, this does not hand Filter to the adapter.
+        ''' </summary>
+        Public Function GetRecordCount(ByVal strSampleNo As String) As Integer
+            Dim vwSampleCheckDA As IvwSampleCheckDataAdapter = DataAdapterFactoryProxy.Instance.GetvwSampleCheckDataAdapter
+            Return vwSampleCheckDA.GetRecordCount(strSampleNo)
+        End Function
+
+
+        ''' <summary>
+        ''' startRow and maxRows go straight to the adapter. For example, startRow 40 with maxRows
+        ''' 20 asks for the 20-row window that begins at row 40.
+        ''' </summary>
+        Public Function FillPage(ByVal strSampleNo As String, ByVal startRow As Integer, ByVal maxRows As Integer) As Integer
+            Dim vwSampleCheckDA As IvwSampleCheckDataAdapter = DataAdapterFactoryProxy.Instance.GetvwSampleCheckDataAdapter
+            ' Set on each call so that the adapter fetched here uses this collection's current
+            ' filter.
+            vwSampleCheckDA.Filter = Me.m_Filter
+            Return vwSampleCheckDA.FillPage(Me.m_DataSet, strSampleNo, startRow, maxRows)
+        End Function
+
+        Public Function Fill(ByVal strSampleNo As String) As Integer
+            Dim vwSampleCheckDA As IvwSampleCheckDataAdapter = DataAdapterFactoryProxy.Instance.GetvwSampleCheckDataAdapter
+            vwSampleCheckDA.Filter = Me.m_Filter
+            Return vwSampleCheckDA.Fill(Me.m_DataSet, strSampleNo)
+        End Function
+
+        Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
+
+            Get
+                Return Me.Item(index)
+            End Get
+
+            Set(ByVal Value As Object)
+                Me.Item(index) = CType(Value, vwSampleCheck)
+            End Set
+
+        End Property
+
+        Public Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
+            Me.Insert(index, CType(value, vwSampleCheck))
+        End Sub
+
+        Public Sub IList_Remove(ByVal value As Object) Implements IList.Remove
+            Me.Remove(CType(value, vwSampleCheck))
+        End Sub
+
+        Public Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
+            Return Me.Contains(CType(value, vwSampleCheck))
+        End Function
+
+        Public Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
+            Return Me.IndexOf(CType(value, vwSampleCheck))
+        End Function
+
+        Public Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
+            Return Me.Add(CType(value, vwSampleCheck))
+        End Function
+
+        Public ReadOnly Property IsReadOnly() As Boolean Implements IList.IsReadOnly
+            Get
+                Return False
+            End Get
+        End Property
+
+
+        Default Public Property Item(ByVal index As Integer) As vwSampleCheck
+
+            Get
+                ' Each read builds a new wrapper over the same row. Two reads give different
+                ' objects, but edits through either one change the table.
+                Return New vwSampleCheck(Me.m_DataTable(index))
+            End Get
+
+            Set(ByVal Value As vwSampleCheck)
+                ' Copies field values into the existing row. The row at index stays the same
+                ' object, and Value's own row is not attached.
+                Me.m_DataTable(index).ItemArray = Value.SampleRow.ItemArray
+            End Set
+
+        End Property
+
+        Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+            Me.m_DataTable(index).Delete()
+        End Sub
+        ''' <summary>
+        ''' index is not used, and the row is always appended at the end.
+        ''' </summary>
+        Public Sub Insert(ByVal index As Integer, ByVal value As vwSampleCheck)
+            Me.Add(value)
+        End Sub
+
+        Public Sub Remove(ByVal value As vwSampleCheck)
+            ' A loaded row is only marked Deleted and stays in the table and in Count until
+            ' changes are accepted. A newly added row is dropped at once.
+            value.SampleRow.Delete()
+        End Sub
+
+        Public Function Contains(ByVal value As vwSampleCheck) As Boolean
+            Return Not (Me.IndexOf(value) = -1)
+        End Function
+
+        Public Sub Clear() Implements IList.Clear
+            Dim row As DataRow
+            ' Loaded rows are only marked Deleted and remain counted until changes are accepted.
+            For Each row In Me.m_DataTable
+                row.Delete()
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Rows are matched by reference, so a wrapper over a different row with equal values gives
+        ''' -1.
+        ''' </summary>
+        Public Function IndexOf(ByVal value As vwSampleCheck) As Integer
+            Dim upperValue As Integer = Me.m_DataTable.Count - 1
+            Dim lowerValue As Integer = 0
+            Dim index As Integer
+            For index = lowerValue To upperValue
+                If Me.m_DataTable(index).Equals(value.SampleRow) Then
+                    Return index
+                End If
+            Next
+            Return -1
+        End Function
+
+
+        Public Function Add(ByVal value As vwSampleCheck) As Integer
+
+			' AddSampleRow accepts only a detached row made by this same table. A row from another
+			' table, or one already added, raises an exception.
+			Me.m_DataTable.AddSampleRow(value.SampleRow)
+			' This is the count after adding. With 3 rows, Add returns 4 and the new row sits at
+			' index 3.
+			Return Me.Count
+		End Function
+
+
+		Public ReadOnly Property IsFixedSize() As Boolean Implements IList.IsFixedSize
+			Get
+				Return False
+			End Get
+		End Property
+
+		Public ReadOnly Property IsSynchronized() As Boolean Implements ICollection.IsSynchronized
+			Get
+				Return False
+			End Get
+		End Property
+
+
+		Public ReadOnly Property Count() As Integer Implements ICollection.Count
+			Get
+				Return Me.m_DataTable.Count
+			End Get
+		End Property
+
+		Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements ICollection.CopyTo
+			' Copies the typed DataRow objects themselves, not the vwSampleCheck wrappers that
+			' Item and enumeration give.
+			Me.m_DataTable.Rows.CopyTo(array, index)
+		End Sub
+
+		Public ReadOnly Property SyncRoot() As Object Implements ICollection.SyncRoot
+			Get
+				' No locking is done here, and the sync root is the collection itself.
+				Return Me
+			End Get
+		End Property
+
+		Function GetEnumerator() As System.Collections.IEnumerator Implements IEnumerable.GetEnumerator
+			Return New CollectionEnumerator(Me.m_DataTable)
+		End Function
+
+		''' <summary>
+		''' Walks t.Rows live with no change check. Rows added during a walk are visited, and rows
+		''' marked Deleted are returned too.
+		''' </summary>
+		Private Class CollectionEnumerator
+			Implements IEnumerator
+
+			Private position As Integer = -1
+
+			Private t As vwSampleCheckDataSet.SampleDataTable
+
+			Public Sub New(ByVal t As vwSampleCheckDataSet.SampleDataTable)
+				MyBase.New()
+				Me.t = t
+			End Sub
+
+			Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+				' The bound is re-read on each call. For an empty table the first call compares -1
+				' with -1 and returns False.
+				If (Me.position < (Me.t.Rows.Count - 1)) Then
+					Me.position = (Me.position + 1)
+					Return True
+				End If
+				Return False
+			End Function
+
+			Public Sub Reset() Implements IEnumerator.Reset
+				Me.position = -1
+			End Sub
+
+			Public ReadOnly Property Current() As Object Implements IEnumerator.Current
+				Get
+					' Reading before the first MoveNext uses position -1 and throws. Each read
+					' makes a new wrapper.
+					Return New vwSampleCheck(CType(Me.t.Rows(position), vwSampleCheckDataSet.SampleRow))
+				End Get
+			End Property
+
+		End Class
+
+	End Class
+    
+End Namespace
