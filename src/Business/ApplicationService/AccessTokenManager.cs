@@ -112,25 +112,24 @@ namespace Business.ApplicationService
             Http.MaximumResponseHeadersLength = 4;
             Http.Credentials = CredentialCache.DefaultCredentials;
             // Send the request and wait for response.
-            HttpWebResponse Rsp = (HttpWebResponse)Http.GetResponse();
-
-            string allheaders_string = "";
-
-            for (int i = 0; i < Rsp.Headers.Keys.Count; i++)
+            using (HttpWebResponse Rsp = (HttpWebResponse)Http.GetResponse())
             {
-                allheaders_string = allheaders_string + "\n" + "Header Name:" + Rsp.Headers.Keys[i] + " , Value :" + Rsp.Headers[i];
+                string allheaders_string = "";
+
+                for (int i = 0; i < Rsp.Headers.Keys.Count; i++)
+                {
+                    allheaders_string = allheaders_string + "\n" + "Header Name:" + Rsp.Headers.Keys[i] + " , Value :" + Rsp.Headers[i];
+                }
+
+                Console.WriteLine("Content length is {0}", Rsp.ContentLength);
+                Console.WriteLine("Content type is {0}", Rsp.ContentType);
+                // Pipes the stream to a higher level stream reader with the required encoding format.
+                using (StreamReader readStream = new StreamReader(Rsp.GetResponseStream(), Encoding.UTF8))
+                {
+                    Console.WriteLine("Response stream received.");
+                    string result = readStream.ReadToEnd();
+                }
             }
-
-            Console.WriteLine("Content length is {0}", Rsp.ContentLength);
-            Console.WriteLine("Content type is {0}", Rsp.ContentType);
-            // Pipes the stream to a higher level stream reader with the required encoding format.
-            StreamReader readStream = new StreamReader(Rsp.GetResponseStream(), Encoding.UTF8);
-            Console.WriteLine("Response stream received.");
-            string result = readStream.ReadToEnd();
-
-
-            Rsp.Close();
-            readStream.Close();
             return Get(OauthURligYourCanvasInstanceUrl);
         }
 
@@ -169,21 +168,23 @@ namespace Business.ApplicationService
             parameters.Add("access_token", access_token);
             parameters.Add("extension", extension);
 
-            var client = new WebClient();
-            client.QueryString = parameters;
-            client.Headers.Add("Content-Type", "application/x-www-form-urlencoded");
-            // The whole file is read into memory and sent as the raw request body. The
-            // Content-Type header above is sent with it as it is.
-            byte[] arr_byte_files = File.ReadAllBytes(filename);
-            byte[] responsebytes = client.UploadData(uri, "POST", arr_byte_files);
-            string responsebody = Encoding.UTF8.GetString(responsebytes);
+            using (var client = new WebClient())
+            {
+                client.QueryString = parameters;
+                client.Headers.Add("Content-Type", "application/x-www-form-urlencoded");
+                // The whole file is read into memory and sent as the raw request body. The
+                // Content-Type header above is sent with it as it is.
+                byte[] arr_byte_files = File.ReadAllBytes(filename);
+                byte[] responsebytes = client.UploadData(uri, "POST", arr_byte_files);
+                string responsebody = Encoding.UTF8.GetString(responsebytes);
 
-            Console.WriteLine("response: " + responsebody);
-            Hashtable o = returnJson(responsebody);
-            // raw_response is added so callers can still read the unparsed body next to the
-            // decoded keys.
-            o["raw_response"] = responsebody;
-            return o;
+                Console.WriteLine("response: " + responsebody);
+                Hashtable o = returnJson(responsebody);
+                // raw_response is added so callers can still read the unparsed body next to the
+                // decoded keys.
+                o["raw_response"] = responsebody;
+                return o;
+            }
         }
 
 
@@ -202,8 +203,8 @@ namespace Business.ApplicationService
             refresh_token = canvasOAuth2Configuration.refresh_token;
             sub_domain = canvasOAuth2Configuration.sub_domain;
 
-            // These values are joined without URL encoding. The same values are also sent in the
-            // form body built below.
+            // These values are joined without URL encoding and are only kept in request_parameters;
+            // the request sends them in the url-encoded form body built below.
             request_parameters = "client_id=" + client_id + "&" +
                                     " client_secret=" + client_secret + "&" +
                                     " redirect_uri=" + redirect_uri + "&" +
@@ -220,14 +221,14 @@ namespace Business.ApplicationService
                 switch (canvasOAuth2Configuration.grant_type)
                 {
                     case "refresh_token":
-                        // For a refresh, the token is added both to the query string and to the
+                        // For a refresh, the token is added both to request_parameters and to the
                         // form body.
                         request_parameters = request_parameters + "&refresh_token=" + refresh_token;
                         parameters.Add("refresh_token", refresh_token);
                         break;
                     case "authorization_code":
                         // This replaces request_parameters instead of appending to it, so for an
-                        // authorization code the query string carries only the code.
+                        // authorization code request_parameters holds only the code.
                         request_parameters = "&code=" + code;
                         parameters.Add("code", code);
                         break;
@@ -238,10 +239,14 @@ namespace Business.ApplicationService
 
                 ServicePointManager.SecurityProtocol |= SecurityProtocolType.Tls11 | SecurityProtocolType.Tls12;
 
-                string uri = "https://" + sub_domain + ".instructure.com/login/oauth2/token?" + request_parameters;
-                var client = new WebClient();
-                client.Headers.Add("Content-Type", "application/x-www-form-urlencoded");
-                byte[] responsebytes = client.UploadValues(uri, "POST", parameters);
+                // The credentials and tokens go only in the form body, not in the URL.
+                string uri = "https://" + sub_domain + ".instructure.com/login/oauth2/token";
+                byte[] responsebytes;
+                using (var client = new WebClient())
+                {
+                    client.Headers.Add("Content-Type", "application/x-www-form-urlencoded");
+                    responsebytes = client.UploadValues(uri, "POST", parameters);
+                }
 
                 string responsebody = Encoding.UTF8.GetString(responsebytes);
 
@@ -271,14 +276,16 @@ namespace Business.ApplicationService
             string uri = "https://" + sub_domain + ".instructure.com/api/v1/accounts/" + account_id + "/sis_imports/" + sis_import_id + ".json?access_token=" + access_token;
             var parameters = new NameValueCollection();
             parameters.Add("access_token", access_token);
-            var client = new WebClient();
-            client.QueryString = parameters;
-            byte[] responsebytes = client.DownloadData(uri);
-            string responsebody = Encoding.UTF8.GetString(responsebytes);
+            using (var client = new WebClient())
+            {
+                client.QueryString = parameters;
+                byte[] responsebytes = client.DownloadData(uri);
+                string responsebody = Encoding.UTF8.GetString(responsebytes);
 
-            Hashtable o = returnJson(responsebody);
-            o["raw_response"] = responsebody;
-            return o;
+                Hashtable o = returnJson(responsebody);
+                o["raw_response"] = responsebody;
+                return o;
+            }
         }
 
         /// <summary>

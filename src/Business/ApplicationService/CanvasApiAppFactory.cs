@@ -154,11 +154,9 @@ namespace Business.ApplicationService
                 apiAppDto.StatusCode = HttpStatusCode.InternalServerError;
                 return apiAppDto;
             }
-            // Reached only when Token returns null. CanvasApiTokenDto is still null here, so the
-            // next line throws a NullReferenceException.
-            apiAppDto.Response = "Ok";
-            apiAppDto.StatusCode = HttpStatusCode.OK;
-            apiAppDto.CanvasApiTokenDto.telreLiaUserSid = canvasApiDto.telreLiaUserSid;
+            // Reached only when Token returns null, so there is no token to return.
+            apiAppDto.Response = "token is null";
+            apiAppDto.StatusCode = HttpStatusCode.InternalServerError;
             return apiAppDto;
         }
     }

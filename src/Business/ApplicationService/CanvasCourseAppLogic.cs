@@ -116,10 +116,9 @@ namespace Business.ApplicationService
                             }
                         }
                     }
-                    // The update path returns the original dto, so the response text and status
-                    // set on apiAppDtoCreate are not what the caller receives, and no instructor
-                    // enrollment is done.
-                    return apiAppDto;
+                    // The update path returns the update result with its response text and status;
+                    // no instructor enrollment is done.
+                    return apiAppDtoCreate;
                 }
 
                 apiAppDto.exists = false;
@@ -172,8 +171,9 @@ namespace Business.ApplicationService
                         // Adding the Isntructor to the course.
                         apiAppDtoIngest.TEntity = canvasApiDto.TEntity;
                         // The request entity replaces TEntity so enrollment can read the teacher's
-                        // details; this runs even when TReturnEntity is null.
-                        EnrollInstructorInCourse(apiAppDtoIngest);
+                        // details; it runs only when the platform returned the new course.
+                        if (apiAppDtoIngest.TReturnEntity != null)
+                            EnrollInstructorInCourse(apiAppDtoIngest);
 
                         return apiAppDtoIngest;
                     }

@@ -73,10 +73,15 @@ namespace Business.ApplicationService
                
                 if (canvasCourse != null)
                 {
-                    // When no local course matches, course_id keeps the caller's value. The
-                    // enrollment path below still dereferences canvasCourse, so a missing course
-                    // ends with a NullReferenceException, not an error status.
+                    // The enrollment path below needs the local course, so a missing course
+                    // returns an error status before any user lookup or account creation.
                     canvasEnrollment.course_id = canvasCourse.CanvasCoursesId.ToString();
+                }
+                else
+                {
+                    canvasApiObj.Response = "Error, Canvas Course is null in Canvas Api Database.";
+                    canvasApiObj.StatusCode = HttpStatusCode.BadRequest;
+                    return canvasApiObj;
                 }
                
                 CanvasUser canvasUser = canvasUserDbService.FindUserBytelreLiaUserSid(canvasEnrollment.telreLiaEnrollmentUserSid, canvasApiObj.CanvasApiTokenDto.ConnectionConfiguration);
@@ -95,11 +100,11 @@ namespace Business.ApplicationService
                     // A search by email is used so that an account that exists on the platform but
                     // not in the local table is reused instead of duplicated.
                     var apiUser = "api/v1/accounts/self/users";
-                    var response = apiHandler.GetApiData(canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.sub_domain, apiUser, canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.access_token, "search_term=" + canvasEnrollment.email);
-                    // The text checks treat an empty body, any body containing "err", or a body
-                    // without "id" as "no match". That sends the flow to account creation,
+                    var response = apiHandler.GetApiData(canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.sub_domain, apiUser, canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.access_token, "search_term=" + Uri.EscapeDataString(canvasEnrollment.email));
+                    // The text checks treat an empty body, the handler's [{"err":...}] failure body,
+                    // or a body without "id" as "no match". That sends the flow to account creation,
                     // including when the search itself failed.
-                    if (response != "" && response != null && response.IndexOf("err") == -1 && response.IndexOf("id") != -1)
+                    if (response != "" && response != null && !response.StartsWith("[{\"err\":") && response.IndexOf("id") != -1)
                     {
                         var apiCanvasUser = JsonConvert.DeserializeObject<List<CanvasApiUser>>(response);
                         // An empty array passes the text checks, but then no user is found and
@@ -134,6 +139,12 @@ namespace Business.ApplicationService
                             // This object is built only in memory and sets Id, not CanvasUsersId.
                             // CreateFactory stores its own local row.
                             canvasUser = new CanvasUser { Id = canvasUserCreate.id, telreLiaUserSid = canvasEnrollment.telreLiaEnrollmentUserSid, email = canvasEnrollment.email };
+                        }
+                        else
+                        {
+                            canvasApiObj.Response = "Error in creating user in Canvas.";
+                            canvasApiObj.StatusCode = HttpStatusCode.ExpectationFailed;
+                            return canvasApiObj;
                         }
                     }
                 }
@@ -243,14 +254,14 @@ namespace Business.ApplicationService
                 }
 
 
-                // One GET per course. A response that fails the text checks skips that course
-                // silently.
+                // One GET per course. An empty body, the handler's [{"err":...}] failure body or a
+                // body without "id" skips that course silently.
                 foreach (var item in CourseList)
                 {
 
                     canvasApiObj.api = "api/v1/courses//" + item.CanvasCoursesId.ToString() + "/enrollments";
                     var response = apiHandler.GetApiData(canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.sub_domain, canvasApiObj.api, canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.access_token, "");
-                    if (response != "" && response != null && response.IndexOf("err") == -1 && response.IndexOf("id") != -1)
+                    if (response != "" && response != null && !response.StartsWith("[{\"err\":") && response.IndexOf("id") != -1)
                     {
                         var apiCanvasEnrollment = JsonConvert.DeserializeObject<List<CanvasApiEnrollment>>(response);
                         if (apiCanvasEnrollment != null)
@@ -298,7 +309,7 @@ namespace Business.ApplicationService
                 // not used, and the method returns null on success.
                 canvasApiObj.api = "api/v1/courses//" + canvasApi.course_id + "/enrollments";
                 var apiEnrollment = apiHandler.GetApiData(canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.sub_domain, canvasApiObj.api, canvasApiObj.CanvasApiTokenDto.CanvasUserAccessToken.access_token, "");
-                if (apiEnrollment!="" && apiEnrollment!=null && apiEnrollment.IndexOf("err")==-1 && apiEnrollment.IndexOf("id")!=-1)
+                if (apiEnrollment!="" && apiEnrollment!=null && !apiEnrollment.StartsWith("[{\"err\":") && apiEnrollment.IndexOf("id")!=-1)
                 {
                     var apiApiCanvasApiImportAttendences = JsonConvert.DeserializeObject<List<CanvasApiImportAttendence>>(apiEnrollment);
 

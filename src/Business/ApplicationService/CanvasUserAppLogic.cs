@@ -55,10 +55,9 @@ namespace Business.ApplicationService
                             if (responseApplogic.TReturnEntity != null)
                             {
                                 CanvasUserCreate canvasUserCreate = responseApplogic.TReturnEntity;
-                                // telreLiaUserSid is taken from the caller's SID on the DTO, not
-                                // from canvasUser.sis_user_id. When EnrollFactory calls this, that
-                                // is the token's user, not the learner.
-                                CanvasUser canvasUserDbCreate = new CanvasUser { TenantId = canvasApiObj.CanvasApiTokenDto.TenantId, CanvasUsersId = canvasUserCreate.id, telreLiaUserSid = canvasApiDto.telreLiaUserSid, email = canvasUser.email, CreatedDate = DateTime.Now, ModifiedDate = DateTime.Now, ModifiedBy = canvasApiDto.telreLiaUserSid, CreatedBy = canvasApiDto.telreLiaUserSid, Status = 1 };
+                                // telreLiaUserSid is the new account's own SID (canvasUser.sis_user_id),
+                                // not the caller's SID on the DTO, which is the operator's.
+                                CanvasUser canvasUserDbCreate = new CanvasUser { TenantId = canvasApiObj.CanvasApiTokenDto.TenantId, CanvasUsersId = canvasUserCreate.id, telreLiaUserSid = canvasUser.sis_user_id, email = canvasUser.email, CreatedDate = DateTime.Now, ModifiedDate = DateTime.Now, ModifiedBy = canvasApiDto.telreLiaUserSid, CreatedBy = canvasApiDto.telreLiaUserSid, Status = 1 };
                                 if (canvasUserDbService.Add(canvasUserDbCreate, responseApplogic.ConnectionConfiguration) == -1)
                                 {
                                     responseApplogic.Response = "Error in adding User to Canvas Api Database.";

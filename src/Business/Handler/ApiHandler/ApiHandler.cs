@@ -198,22 +198,24 @@ namespace Business.Handler.ApiHandler
             outgoingQueryString.Add("access_token", access_token);
             outgoingQueryString.Add("extension", extension);
 
-            WebClient webClient = new WebClient();            
-            webClient.QueryString = outgoingQueryString;
-            webClient.Headers.Add("Content-Type", "application/x-www-form-urlencoded");
+            using (WebClient webClient = new WebClient())
+            {
+                webClient.QueryString = outgoingQueryString;
+                webClient.Headers.Add("Content-Type", "application/x-www-form-urlencoded");
 
-            // The whole file is read into memory and sent as the request body in one piece.
-            byte[] reqHTML = System.IO.File.ReadAllBytes(filename);
+                // The whole file is read into memory and sent as the request body in one piece.
+                byte[] reqHTML = System.IO.File.ReadAllBytes(filename);
 
-            byte[] respHTML = webClient.UploadData(uri, "POST", reqHTML);
+                byte[] respHTML = webClient.UploadData(uri, "POST", reqHTML);
 
-            string TempStr = System.Text.Encoding.UTF8.GetString(respHTML);
-            Console.WriteLine("response: " + TempStr);
-            Hashtable jsonObj = (Hashtable)returnJson(TempStr);
-            // The parsed object is cast to Hashtable, so the response must be a JSON object.
-            // raw_response keeps the unparsed body for logging.
-            jsonObj["raw_response"] = TempStr;
-            return jsonObj;
+                string TempStr = System.Text.Encoding.UTF8.GetString(respHTML);
+                Console.WriteLine("response: " + TempStr);
+                Hashtable jsonObj = (Hashtable)returnJson(TempStr);
+                // The parsed object is cast to Hashtable, so the response must be a JSON object.
+                // raw_response keeps the unparsed body for logging.
+                jsonObj["raw_response"] = TempStr;
+                return jsonObj;
+            }
         }
 
         public Hashtable PostApiData(string _sub_domain, string _api, string _access_token, string data, bool exist)
@@ -228,7 +230,8 @@ namespace Business.Handler.ApiHandler
             access_token = _access_token;
             
 
-            if (!validateSettings())
+            // Only the access token is needed here; code and client credentials are not used.
+            if (access_token != null)
             {
                 string uri = "https://" + sub_domain + ".instructure.com/" + api + "?access_token=" + access_token;
                 WebClient webClient = new WebClient();
@@ -240,7 +243,6 @@ namespace Business.Handler.ApiHandler
                 {
                     webClient.Headers[HttpRequestHeader.ContentType] = "application/json";
                     string response = webClient.UploadString(uri, method, data);
-                    webClient.Dispose();
                     Hashtable jsonObj = (Hashtable)returnJson(response);
                     jsonObj["raw_response"] = response;
                     jsonObj["status_code"] = "ok";
@@ -254,6 +256,10 @@ namespace Business.Handler.ApiHandler
                     jsonObj["status_code"] = "error";
                     jsonObj["response"] = err.Message;
                     return jsonObj;
+                }
+                finally
+                {
+                    webClient.Dispose();
                 }
             }
             else
@@ -280,16 +286,18 @@ namespace Business.Handler.ApiHandler
             string uri = "https://" + sub_domain + ".instructure.com/api/v1/accounts/" + account_id + "/sis_imports/" + sis_import_id + ".json?access_token=" + access_token;
             NameValueCollection outgoingQueryString = new NameValueCollection();
 
-            WebClient webClient = new WebClient();
-            outgoingQueryString.Add("access_token", access_token);
-            webClient.QueryString = outgoingQueryString;
+            using (WebClient webClient = new WebClient())
+            {
+                outgoingQueryString.Add("access_token", access_token);
+                webClient.QueryString = outgoingQueryString;
 
-            byte[] reqHTML = webClient.DownloadData(uri);
+                byte[] reqHTML = webClient.DownloadData(uri);
 
-            string TempStr = System.Text.Encoding.UTF8.GetString(reqHTML);
-            Hashtable jsonObj = (Hashtable)returnJson(TempStr);
-            jsonObj["raw_response"] = TempStr;
-            return jsonObj;
+                string TempStr = System.Text.Encoding.UTF8.GetString(reqHTML);
+                Hashtable jsonObj = (Hashtable)returnJson(TempStr);
+                jsonObj["raw_response"] = TempStr;
+                return jsonObj;
+            }
         }
 
 
