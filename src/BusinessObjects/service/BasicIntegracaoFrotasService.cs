@@ -143,6 +143,7 @@ namespace BusinessObjects.service
                     if (os.SituacaoOS != "Faturada" && os.SituacaoOS != "Enviado para Financeiro") continue; 
                 
                     leitura.NumeroDeOrdensDeServico++;
+                    FaturavelBO faturavel = null, faturavelDeRebate = null;
                     
                     //lançamento do faturável
                     foreach (var orcamento in os.Orcamentos)
@@ -220,18 +221,18 @@ namespace BusinessObjects.service
 
                         orgaoDoEmpenho.Repositorio = orgaoDoEmpenho.Repositorio ?? repositorio;
                         
-                        if(os.SituacaoOS == "Faturada")
+                        if(os.SituacaoOS == "Faturada" && faturavel == null)
                         {
-                            var faturavel = os.CriaFaturavel(origem);
+                            faturavel = os.CriaFaturavel(origem);
                             faturaveis.Add(faturavel);
                         }
 
                         var ordem = os.CriaOrdemDeCompra(origem, orcamento, IdEmpresa, ItemDeEstoquePecas, ItemDeEstoqueServicos, prazosDePagamento);
                         ordensDeCompra.Add(ordem);
 
-                        if(fornecedor.FormaDeLancamentoDosRebates == FormasDeLancamentoDeRebates.Faturamento)
+                        if(fornecedor.FormaDeLancamentoDosRebates == FormasDeLancamentoDeRebates.Faturamento && faturavelDeRebate == null)
                         {
-                            var faturavelDeRebate = os.CriaFaturavelDeRebate(origem, IdEmpresa);
+                            faturavelDeRebate = os.CriaFaturavelDeRebate(origem, IdEmpresa);
                             faturaveis.Add(faturavelDeRebate);
                         }
 
@@ -378,8 +379,9 @@ namespace BusinessObjects.service
                     return null;
                 }
 
-                WebClient webClient = new WebClient();
-                var dados = webClient.DownloadData(endereco);
+                byte[] dados;
+                using (WebClient webClient = new WebClient())
+                    dados = webClient.DownloadData(endereco);
 
                 var arquivo = new ArquivoBO
                 {

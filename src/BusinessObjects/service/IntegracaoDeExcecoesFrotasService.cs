@@ -82,15 +82,14 @@ namespace BusinessObjects.service
 
                     if (prazos == null)
                     {
-                        // This branch rewrites the original exception to point at the budget, yet
-                        // the same exception is still added to the resolved list once the budget
-                        // loop ends.
-                        excecao.Descricao = $"Não foi possível enquadrar a OS {ordem.NumeroDaOS} em nenhuma faixa de prazo de pagamento";
-                        excecao.Objeto = "Orçamento";
-                        excecao.IdObjeto = orcamento.Id;
-                        excecao.NumeroDaOS = orcamento.NumeroDaOS;
-                        excecao.NumeroDoOrcamento = orcamento.NumeroDoOrcamento;
-                        excecoesEmAberto.Add(excecao);
+                        // This branch points the new exception at the budget, while the original
+                        // exception is still added to the resolved list once the budget loop ends.
+                        excecaoEmAberto.Descricao = $"Não foi possível enquadrar a OS {ordem.NumeroDaOS} em nenhuma faixa de prazo de pagamento";
+                        excecaoEmAberto.Objeto = "Orçamento";
+                        excecaoEmAberto.IdObjeto = orcamento.Id;
+                        excecaoEmAberto.NumeroDaOS = orcamento.NumeroDaOS;
+                        excecaoEmAberto.NumeroDoOrcamento = orcamento.NumeroDoOrcamento;
+                        excecoesEmAberto.Add(excecaoEmAberto);
                         continue;
                     }
 
