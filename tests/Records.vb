@@ -41,4 +41,14 @@ Friend Module Records
 		sample.Update()
 		Return sample
 	End Function
+
+	' Adds two new rows through the list interface, checks that Clear leaves none, and gives the
+	' index that Add returned for the second.
+	Public Function AddTwoThenClear(list As IList, newItem As Func(Of Object)) As Integer
+		list.Add(newItem())
+		Dim index As Integer = list.Add(newItem())
+		list.Clear()
+		Assert.Equal(0, list.Count)
+		Return index
+	End Function
 End Module

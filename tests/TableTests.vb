@@ -177,4 +177,63 @@ Public Class TableTests
 		Assert.Equal(2, page.FillPageByUserID(ann.UserID, 0, 5))
 		Assert.Equal("S-5", page(1).SampleNo)
 	End Sub
+
+	<Fact>
+	Public Sub WrappersTakenFromAListKeepTheirOwnRows()
+		Dim soil As Project = SaveProject("P-1", "Soil")
+		Dim ann As User = SaveUser("U-1", "Ann")
+		SaveProject("P-2", "Water")
+		SaveUser("U-2", "Bob")
+		SaveSample("S-1", "Core", soil, ann, New Date(2026, 3, 1))
+		SaveSample("S-2", "Jar", soil, ann, New Date(2026, 3, 2))
+
+		' After Update the wrapper of the second row still reads that row, and after Delete a
+		' second Delete removes nothing more.
+		Dim projects As New ProjectCollection()
+		projects.Fill()
+		Dim water As Project = projects(1)
+		water.ProjectName = "Lake"
+		water.Update()
+		Assert.Equal("P-2", water.ProjectNo)
+		water.Delete()
+		water.Delete()
+		Assert.Equal(1, projects.GetRecordCount())
+
+		Dim users As New UserCollection()
+		users.Fill()
+		Dim bob As User = users(1)
+		bob.UserName = "Rob"
+		bob.Update()
+		Assert.Equal("U-2", bob.UserNo)
+		bob.Delete()
+		bob.Delete()
+		Assert.Equal(1, users.GetRecordCount())
+
+		Dim samples As New SampleCollection()
+		samples.Fill()
+		Dim jar As Sample = samples(1)
+		jar.SampleLocation = "Freezer"
+		jar.Update()
+		Assert.Equal("S-2", jar.SampleNo)
+		jar.Delete()
+		jar.Delete()
+		Assert.Equal(1, samples.GetRecordCount())
+	End Sub
+
+	<Fact>
+	Public Sub ListsClearRowsNotYetSavedAndCopyOutWrappers()
+		Dim projects As New ProjectCollection()
+		AddTwoThenClear(projects, Function() projects.NewProject())
+		Dim samples As New SampleCollection()
+		AddTwoThenClear(samples, Function() samples.NewSample())
+		Dim users As New UserCollection()
+		AddTwoThenClear(users, Function() users.NewUser())
+
+		Dim user As User = users.NewUser()
+		user.UserNo = "U-1"
+		users.Add(user)
+		Dim copy(0) As User
+		users.CopyTo(copy, 0)
+		Assert.Equal("U-1", copy(0).UserNo)
+	End Sub
 End Class

@@ -78,10 +78,11 @@ Namespace SampleTrackingSystemDK
 			DataAdapterFactoryProxy.Instance.GetProjectDataAdapter().Update(m_DataSet)
 			
 			' after successful update get the updated row (important for getting new identity)
-			If (m_DataSet.Project.Rows.Count > 0) Then
-				' Assumes this object's row is the table's first row, as after Fill or for a new
-				' object. Skipped when the table is empty, as after an accepted delete.
-				m_DataRow = m_DataSet.Project(0)
+			Dim index As Integer = m_DataSet.Project.Rows.IndexOf(m_DataRow)
+			If (index >= 0) Then
+				' The row keeps its own place, which need not be the first, as for a row of a
+				' collection. Skipped once an accepted delete has taken the row out of the table.
+				m_DataRow = m_DataSet.Project(index)
 			End If
 		End Sub
 		

@@ -259,7 +259,7 @@ Namespace SampleTrackingSystemDK
 		
 		' insert a Sample into the collection
 		Public Sub Insert(index As Integer, value As Sample)
-			Add(value)
+			m_DataTable.Rows.InsertAt(value.SampleRow, index)
 		End Sub
 		
 		' remove a Sample from the collection
@@ -276,7 +276,8 @@ Namespace SampleTrackingSystemDK
 		Public Sub Clear() Implements IList.Clear
 			Dim r As DataRow			
 			' Each row is only marked deleted; the database rows go on the next Update.
-			For Each r In m_DataTable
+			' Select copies the rows first, since Delete drops an added row from the table at once.
+			For Each r In m_DataTable.Select()
 					r.Delete()
 			Next		
 		End Sub 
@@ -298,7 +299,7 @@ Namespace SampleTrackingSystemDK
 			' The row must not yet belong to a table, as with one from NewSample; adding an
 			' attached row throws.
 			m_DataTable.AddSampleRow(value.SampleRow)		
-			Return Count				
+			Return Count - 1
 		End Function
 		
 		' Get a value indicating whether the Collection is readonly
@@ -331,9 +332,9 @@ Namespace SampleTrackingSystemDK
 		End Property
 	
 		Public Sub CopyTo(array As System.Array, index As Integer) Implements ICollection.CopyTo
-			' Copies DataRow objects, not Sample wrappers, so the target array must accept
-			' DataRows.
-			m_DataTable.Rows.CopyTo(array, index)
+			For i As Integer = 0 To Count - 1
+				array.SetValue(Item(i), index + i)
+			Next
 		End Sub
 		
 		Public ReadOnly Property SyncRoot() As System.Object Implements ICollection.SyncRoot

@@ -177,8 +177,7 @@ Public Class UserCollection
     End Sub
 
     Public Sub Insert(ByVal index As Integer, ByVal value As User)
-        ' The index is not used; the row always goes to the end of the table.
-        Add(value)
+        m_DataTable.Rows.InsertAt(value.UserRow, index)
     End Sub
 
     Public Sub Remove(ByVal value As User)
@@ -191,7 +190,8 @@ Public Class UserCollection
 
     Public Sub Clear() Implements IList.Clear
         Dim row As DataRow
-        For Each row In Me.m_DataTable
+        ' Select copies the rows first, since Delete drops an added row from the table at once.
+        For Each row In Me.m_DataTable.Select()
             row.Delete()
         Next
     End Sub
@@ -211,7 +211,7 @@ Public Class UserCollection
     Public Function Add(ByVal value As User) As Integer
         ' The row must not already belong to a table; adding it throws if it does.
         m_DataTable.AddUserRow(value.UserRow)
-        Return Me.Count
+        Return Me.Count - 1
     End Function
 
     Public ReadOnly Property IsFixedSize() As Boolean _
@@ -241,8 +241,9 @@ Public Class UserCollection
 
     Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) _
         Implements ICollection.CopyTo
-        ' The array receives the typed data rows themselves, not User wrappers.
-        Me.m_DataTable.Rows.CopyTo(array, index)
+        For i As Integer = 0 To Me.Count - 1
+            array.SetValue(Me.Item(i), index + i)
+        Next
     End Sub
 
     Public ReadOnly Property SyncRoot() As Object Implements ICollection.SyncRoot
