@@ -58,6 +58,11 @@ Public Class ViewTests
 		Assert.Equal("Soil", march(1).ProjectName)
 		Assert.Equal(4, New vwSampleCollection().GetRecordCount("", "", "", "", New Date(2026, 3, 1), New Date(2026, 3, 31)))
 		Assert.Equal(1, New vwSampleCollection().Fill("", "", "", "Freezer", New Date(2026, 3, 1), New Date(2026, 4, 1)))
+
+		' The count and the pages both apply the Filter.
+		Dim filtered As New vwSampleCollection() With {.Filter = """SampleNo"" <> 'S-1'"}
+		Assert.Equal(3, filtered.GetRecordCount("", "", "", "", New Date(2026, 3, 1), New Date(2026, 3, 31)))
+		Assert.Equal(3, filtered.Fill("", "", "", "", New Date(2026, 3, 1), New Date(2026, 3, 31)))
 	End Sub
 
 	<Fact>
@@ -109,5 +114,21 @@ Public Class ViewTests
 		Assert.Equal("Ann", taken(0).UserName)
 		Assert.Equal(0, New vwUserCheckCollection().GetRecordCount("U-2", True))
 		Assert.Equal(0, New vwUserCheckCollection().Fill("U-9", True))
+	End Sub
+
+	<Fact>
+	Public Sub ViewListsGiveTheIndexOfAnAddedRowAndClearRowsNotYetAccepted()
+		Dim projects As New vwProjectCollection()
+		Assert.Equal(1, AddTwoThenClear(projects, Function() New vwProject(projects.ProjectDataTable.NewProjectRow())))
+		Dim projectChecks As New vwProjectCheckCollection()
+		AddTwoThenClear(projectChecks, Function() New vwProjectCheck(projectChecks.ProjectDataTable.NewProjectRow()))
+		Dim samples As New vwSampleCollection()
+		AddTwoThenClear(samples, Function() New vwSample(samples.SampleDataTable.NewSampleRow()))
+		Dim projectSamples As New vwSampleByProjectIDCollection()
+		Assert.Equal(1, AddTwoThenClear(projectSamples, Function() New vwSampleByProjectID(projectSamples.SampleDataTable.NewSampleRow())))
+		Dim sampleChecks As New vwSampleCheckCollection()
+		Assert.Equal(1, AddTwoThenClear(sampleChecks, Function() New vwSampleCheck(sampleChecks.SampleDataTable.NewSampleRow())))
+		Dim userChecks As New vwUserCheckCollection()
+		Assert.Equal(1, AddTwoThenClear(userChecks, Function() New vwUserCheck(userChecks.UserDataTable.NewUserRow())))
 	End Sub
 End Class

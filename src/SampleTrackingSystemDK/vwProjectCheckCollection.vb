@@ -83,6 +83,7 @@ Public Class vwProjectCheckCollection
         ' The adapter is fetched from the factory on each call and is not held by the collection.
         Dim adapter As IvwProjectCheckDataAdapter = _
           DataAdapterFactoryProxy.Instance.GetvwProjectCheckDataAdapter
+        adapter.Filter = m_Filter
         Return adapter.GetRecordCount(strProjectNo, blnIsActive)
     End Function
 
@@ -179,8 +180,7 @@ Public Class vwProjectCheckCollection
     End Sub
 
     Public Sub Insert(ByVal index As Int32, ByVal value As vwProjectCheck)
-        ' The index is ignored, and the row is appended at the end.
-        Add(value)
+        m_DataTable.Rows.InsertAt(value.ProjectRow, index)
     End Sub
 
     Public Sub Remove(ByVal value As vwProjectCheck)
@@ -193,7 +193,8 @@ Public Class vwProjectCheckCollection
 
     Public Sub Clear() Implements IList.Clear
         Dim row As DataRow
-        For Each row In Me.m_DataTable
+        ' Select copies the rows first, since Delete drops an added row from the table at once.
+        For Each row In Me.m_DataTable.Select()
             row.Delete()
         Next
     End Sub
@@ -213,7 +214,7 @@ Public Class vwProjectCheckCollection
     Public Function Add(ByVal value As vwProjectCheck) As Int32
         ' The row must not already belong to a table, or adding it throws.
         m_DataTable.AddProjectRow(value.ProjectRow)
-        Return Me.Count
+        Return Me.Count - 1
     End Function
 
     Public ReadOnly Property IsFixedSize() As Boolean _
@@ -243,8 +244,9 @@ Public Class vwProjectCheckCollection
 
     Public Sub CopyTo(ByVal array As System.Array, ByVal index As Int32) _
         Implements ICollection.CopyTo
-        ' The array receives typed data rows, not wrappers.
-        Me.m_DataTable.Rows.CopyTo(array, index)
+        For i As Integer = 0 To Me.Count - 1
+            array.SetValue(Me.Item(i), index + i)
+        Next
     End Sub
 
     Public ReadOnly Property SyncRoot() As Object Implements ICollection.SyncRoot

@@ -83,6 +83,7 @@ Public Class vwProjectCollection
         ' The adapter is fetched from the factory on every call and is not kept by the collection.
         Dim adapter As IvwProjectDataAdapter = _
           DataAdapterFactoryProxy.Instance.GetvwProjectDataAdapter
+        adapter.Filter = m_Filter
         Return adapter.GetRecordCount(strProjectNo, strProjectName, blnIsActive)
     End Function
 
@@ -183,8 +184,7 @@ Public Class vwProjectCollection
     End Sub
 
     Public Sub Insert(ByVal index As Int32, ByVal value As vwProject)
-        ' The index is ignored, and the row always goes to the end of the table.
-        Add(value)
+        m_DataTable.Rows.InsertAt(value.ProjectRow, index)
     End Sub
 
     Public Sub Remove(ByVal value As vwProject)
@@ -197,7 +197,8 @@ Public Class vwProjectCollection
 
     Public Sub Clear() Implements IList.Clear
         Dim row As DataRow
-        For Each row In Me.m_DataTable
+        ' Select copies the rows first, since Delete drops an added row from the table at once.
+        For Each row In Me.m_DataTable.Select()
             row.Delete()
         Next
     End Sub
@@ -217,7 +218,7 @@ Public Class vwProjectCollection
     Public Function Add(ByVal value As vwProject) As Int32
         ' The row must not already belong to a table, or adding it throws.
         m_DataTable.AddProjectRow(value.ProjectRow)
-        Return Me.Count
+        Return Me.Count - 1
     End Function
 
     Public ReadOnly Property IsFixedSize() As Boolean _
@@ -247,8 +248,9 @@ Public Class vwProjectCollection
 
     Public Sub CopyTo(ByVal array As System.Array, ByVal index As Int32) _
         Implements ICollection.CopyTo
-        ' The array receives typed data rows, not vwProject wrappers.
-        Me.m_DataTable.Rows.CopyTo(array, index)
+        For i As Integer = 0 To Me.Count - 1
+            array.SetValue(Me.Item(i), index + i)
+        Next
     End Sub
 
     Public ReadOnly Property SyncRoot() As Object Implements ICollection.SyncRoot

@@ -85,6 +85,7 @@ Public Class vwSampleCollection
           DataAdapterFactoryProxy.Instance.GetvwSampleDataAdapter
         ' Takes the same six search values as FillPage. A paging screen passes identical values to
         ' both so the count and the pages describe one result.
+        adapter.Filter = m_Filter
         Return adapter.GetRecordCount(strSampleNo, strSampleName, strProjectName, strSampleLocation, dtStartDate, dtEndDate)
     End Function
 
@@ -189,8 +190,7 @@ Public Class vwSampleCollection
     End Sub
 
     Public Sub Insert(ByVal index As Int32, ByVal value As vwSample)
-        ' The index is ignored, and the row always goes to the end of the table.
-        Add(value)
+        m_DataTable.Rows.InsertAt(value.SampleRow, index)
     End Sub
 
     Public Sub Remove(ByVal value As vwSample)
@@ -203,7 +203,8 @@ Public Class vwSampleCollection
 
     Public Sub Clear() Implements IList.Clear
         Dim row As DataRow
-        For Each row In Me.m_DataTable
+        ' Select copies the rows first, since Delete drops an added row from the table at once.
+        For Each row In Me.m_DataTable.Select()
             row.Delete()
         Next
     End Sub
@@ -223,7 +224,7 @@ Public Class vwSampleCollection
     Public Function Add(ByVal value As vwSample) As Int32
         ' The row must not already belong to a table, or adding it throws.
         m_DataTable.AddSampleRow(value.SampleRow)
-        Return Me.Count
+        Return Me.Count - 1
     End Function
 
     Public ReadOnly Property IsFixedSize() As Boolean _
@@ -253,8 +254,9 @@ Public Class vwSampleCollection
 
     Public Sub CopyTo(ByVal array As System.Array, ByVal index As Int32) _
         Implements ICollection.CopyTo
-        ' The array receives typed data rows, not vwSample wrappers.
-        Me.m_DataTable.Rows.CopyTo(array, index)
+        For i As Integer = 0 To Me.Count - 1
+            array.SetValue(Me.Item(i), index + i)
+        Next
     End Sub
 
     Public ReadOnly Property SyncRoot() As Object Implements ICollection.SyncRoot

@@ -64,10 +64,11 @@ Namespace SampleTrackingSystemDK
 
 
         ''' <summary>
-        ''' Unlike Fill and FillPage, this does not hand Filter to the adapter.
+        ''' Like Fill and FillPage, this hands Filter to the adapter, so the count fits the pages.
         ''' </summary>
         Public Function GetRecordCount(ByVal strUserNo As String, ByVal blnUserIsActive As Boolean) As Integer
             Dim vwUserCheckDA As IvwUserCheckDataAdapter = DataAdapterFactoryProxy.Instance.GetvwUserCheckDataAdapter
+            vwUserCheckDA.Filter = Me.m_Filter
             Return vwUserCheckDA.GetRecordCount(strUserNo, blnUserIsActive)
         End Function
 
@@ -149,10 +150,10 @@ Namespace SampleTrackingSystemDK
             Me.m_DataTable(index).Delete()
         End Sub
         ''' <summary>
-        ''' index is not used, and the row is always appended at the end.
+        ''' The row goes in at index, and the rows from there on move down one place.
         ''' </summary>
         Public Sub Insert(ByVal index As Integer, ByVal value As vwUserCheck)
-            Me.Add(value)
+            Me.m_DataTable.Rows.InsertAt(value.UserRow, index)
         End Sub
 
         Public Sub Remove(ByVal value As vwUserCheck)
@@ -168,7 +169,8 @@ Namespace SampleTrackingSystemDK
         Public Sub Clear() Implements IList.Clear
             Dim row As DataRow
             ' Loaded rows are only marked Deleted and remain counted until changes are accepted.
-            For Each row In Me.m_DataTable
+            ' Select copies the rows first, since Delete drops an added row from the table at once.
+            For Each row In Me.m_DataTable.Select()
                 row.Delete()
             Next
         End Sub
@@ -195,9 +197,7 @@ Namespace SampleTrackingSystemDK
 			' AddUserRow accepts only a detached row made by this same table. A row from another
 			' table, or one already added, raises an exception.
 			Me.m_DataTable.AddUserRow(value.UserRow)
-			' This is the count after adding. With 3 rows, Add returns 4 and the new row sits at
-			' index 3.
-			Return Me.Count
+			Return Me.Count - 1
 		End Function
 
 
@@ -221,9 +221,9 @@ Namespace SampleTrackingSystemDK
 		End Property
 
 		Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements ICollection.CopyTo
-			' Copies the typed DataRow objects themselves, not the vwUserCheck wrappers that Item
-			' and enumeration give.
-			Me.m_DataTable.Rows.CopyTo(array, index)
+			For i As Integer = 0 To Me.Count - 1
+				array.SetValue(Me.Item(i), index + i)
+			Next
 		End Sub
 
 		Public ReadOnly Property SyncRoot() As Object Implements ICollection.SyncRoot
