@@ -345,7 +345,7 @@ Namespace SampleTrackingSystemDK
 		End Property
 		
 		Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-			return CType(New CollectionEnumerator(m_DataTable), IEnumerator)
+			return New CollectionEnumerator(m_DataTable)
 		End Function
 		
 		Private Class CollectionEnumerator
