@@ -189,10 +189,8 @@ Namespace SampleTrackingSystemDK
 		''' -1.
 		''' </summary>
 		Public Function IndexOf(ByVal value As vwSampleByProjectID) As Integer
-			Dim upperValue As Integer = Me.m_DataTable.Count - 1
-			Dim lowerValue As Integer = 0
 			Dim index As Integer
-			For index = lowerValue To upperValue
+			For index = 0 To Me.m_DataTable.Count - 1
 				If Me.m_DataTable(index).Equals(value.SampleRow) Then
 					Return index
 				End If

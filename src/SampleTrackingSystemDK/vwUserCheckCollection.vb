@@ -180,10 +180,8 @@ Namespace SampleTrackingSystemDK
         ''' -1.
         ''' </summary>
         Public Function IndexOf(ByVal value As vwUserCheck) As Integer
-            Dim upperValue As Integer = Me.m_DataTable.Count - 1
-            Dim lowerValue As Integer = 0
             Dim index As Integer
-            For index = lowerValue To upperValue
+            For index = 0 To Me.m_DataTable.Count - 1
                 If Me.m_DataTable(index).Equals(value.UserRow) Then
                     Return index
                 End If
